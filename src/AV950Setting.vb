@@ -1843,7 +1843,7 @@ Public Class AV950Setting
     ''' (close, escaped quote, reopen), so it's becomes 'it'\''s'. Empty or Nothing comes back
     ''' unchanged, so nothing follows the key in the command.
     ''' </summary>
-    Private Function shell_quote(ByVal value As Object) As String
+    Friend Shared Function shell_quote(ByVal value As Object) As String
         Dim s As String = CStr(value)
         If String.IsNullOrEmpty(s) Then
             Return s
