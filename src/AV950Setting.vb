@@ -248,6 +248,10 @@ Public Class AV950Setting
             End If
         Catch ex As Exception
         End Try
+        ' The previews of one unit that ShowPreview opened.
+        For Each f As Form In Me.OwnedForms
+            f.Close()
+        Next
         If t_udp_server IsNot Nothing Then
             If t_udp_server.IsAlive Then
                 t_udp_server.Abort()
@@ -1265,15 +1269,31 @@ Public Class AV950Setting
         Return r
     End Function
 
+    ''' <summary>
+    ''' A right-click on a row selects it, keeps its IP and opens mnuCell there, titled with the
+    ''' table and the IP. Anywhere else nothing happens.
+    ''' </summary>
     Private Sub dgvTx_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgvTx.MouseDown
-
+        Dim dg As DataGridView = sender
+        Dim i As Integer = dg.HitTest(e.X, e.Y).RowIndex
+        If e.Button <> MouseButtons.Right Or i < 0 Then
+            Exit Sub
+        End If
+        dg.CurrentCell = dg.Rows(i).Cells(0)
+        MenuSelectedIP = dg.Rows(i).Tag
+        mnuItemTitle.Text = IIf(dg Is dgvTx, "Tx ", "Rx ") & MenuSelectedIP
+        mnuCell.Show(dg, e.Location)
     End Sub
 
     Private Sub dgvRx_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgvRx.MouseDown
-
+        dgvTx_MouseDown(sender, e)
     End Sub
     Private Sub mnuCell_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles mnuCell.ItemClicked
-
+        If e.ClickedItem Is mnuItemPreivew Then
+            ShowPreview(MenuSelectedIP)
+        ElseIf e.ClickedItem Is mnuItemDetail Then
+            ShowDetail(MenuSelectedIP)
+        End If
     End Sub
 
     ''' <summary>
@@ -1835,7 +1855,7 @@ Public Class AV950Setting
             End If
             Dim p As New Preview(ipLocalEndPoint)
             p.AddSnapshot(dev_list(ip), 0)
-            p.Show()
+            p.Show(Me)
         End If
     End Sub
     ''' <summary>

@@ -340,7 +340,8 @@ Public Class Preview
 
     Private Sub show_image(ByRef s As Snapshot, ByRef m As MemoryStream)
 
-        s.Image.Image = Image.FromStream(m)
+        ' A copy, because the stream is closed below and an image read from a stream needs it.
+        s.Image.Image = New Bitmap(Image.FromStream(m))
         m.Dispose()
     End Sub
 End Class
