@@ -35,9 +35,24 @@ Module Lab
     Function OpenMain() As AV950Setting
         Dim f As New AV950Setting(PC, "255.255.255.0")
         f.Show()
-        Assert.True(WaitFor(Function() f.dgvTx.Rows.Count + f.dgvRx.Rows.Count = 4 And f.status_txt.Text = "Ready."), "the four units are listed")
+        Dim listed As Boolean = WaitFor(Function() f.dgvTx.Rows.Count + f.dgvRx.Rows.Count = 4 And f.status_txt.Text = "Ready.")
+        If Not listed Then
+            Shut(f)
+        End If
+        Assert.True(listed, "the four units are listed")
         Return f
     End Function
+
+    ''' <summary>
+    ''' Closes the main window, then lets go of the sockets that its stopped threads leave open, as
+    ''' the end of the process does: here several main windows share one process.
+    ''' </summary>
+    Sub Shut(ByVal f As Form)
+        f.Close()
+        Thread.Sleep(500)
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+    End Sub
 
     Function Row(ByVal f As AV950Setting, ByVal ip As String) As DataGridViewRow
         Return f.dgvTx.Rows.Cast(Of DataGridViewRow).Concat(f.dgvRx.Rows.Cast(Of DataGridViewRow)).FirstOrDefault(Function(r) ip.Equals(r.Tag))
@@ -72,9 +87,9 @@ Module Lab
 
     ''' <summary>
     ''' Answers the next form of type T (and title, if given) that shows, while a modal dialog holds
-    ''' this thread.
+    ''' this thread. Dispose the timer to stop waiting.
     ''' </summary>
-    Sub Answer(Of T As Form)(ByVal act As Action(Of T), Optional ByVal title As String = Nothing)
+    Function Answer(Of T As Form)(ByVal act As Action(Of T), Optional ByVal title As String = Nothing) As IDisposable
         Dim tm As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler tm.Tick, Sub()
                                 Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible And (title Is Nothing OrElse x.Text = title))
@@ -84,7 +99,8 @@ Module Lab
                                 End If
                             End Sub
         tm.Start()
-    End Sub
+        Return tm
+    End Function
 
     Sub Click(ByVal f As Form, ByVal button As String)
         f.Controls.Cast(Of Control).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = button).PerformClick()
@@ -101,6 +117,10 @@ Module Lab
         Raise(dg, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 20, y, 0))
     End Sub
 
+    Sub Choose(ByVal f As AV950Setting, ByVal item As ToolStripItem)
+        Raise(f.mnuCell, "OnItemClicked", New ToolStripItemClickedEventArgs(item))
+    End Sub
+
     Sub DoubleClick(ByVal dg As DataGridView, ByVal row As Integer)
         Raise(dg, "OnCellMouseDoubleClick", New DataGridViewCellMouseEventArgs(0, row, 5, 5, New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)))
     End Sub
@@ -115,7 +135,7 @@ Module Lab
     ''' </summary>
     Function Shows(ByVal p As Preview, ByVal title As String) As Boolean
         Dim l As Control = p.Controls.OfType(Of Label).FirstOrDefault(Function(x) x.Text = title)
-        Return l IsNot Nothing AndAlso p.Controls.OfType(Of PictureBox).Any(Function(x) x.Top = l.Bottom And x.Image IsNot Nothing)
+        Return l IsNot Nothing AndAlso CType(p.Controls(p.Controls.GetChildIndex(l) + 1), PictureBox).Image IsNot Nothing
     End Function
 
     Function Xdotool(ByVal args As String) As String
