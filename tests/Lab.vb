@@ -1,4 +1,6 @@
+Imports System.Collections.Concurrent
 Imports System.Reflection
+Imports System.Runtime.ExceptionServices
 Imports System.Runtime.InteropServices
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -13,6 +15,42 @@ Module Lab
     Public Const RX As String = "10.77.0.12"
     Public Const OLD_RX As String = "10.77.0.13"
     Public Const FAR_TX As String = "10.78.0.21"
+
+    Private ui_work As New BlockingCollection(Of Action)
+    Private ui_thread As Thread
+
+    ''' <summary>
+    ''' Runs a test on the one thread that makes and runs every form of the tests: Mono's forms do
+    ''' not take well to a new thread for each test.
+    ''' </summary>
+    Sub OnUi(ByVal body As Action)
+        SyncLock ui_work
+            If ui_thread Is Nothing Then
+                ui_thread = New Thread(Sub()
+                                           For Each a As Action In ui_work.GetConsumingEnumerable()
+                                               a()
+                                           Next
+                                       End Sub)
+                ui_thread.IsBackground = True
+                ui_thread.Start()
+            End If
+        End SyncLock
+        Dim failure As ExceptionDispatchInfo = Nothing
+        Using done As New ManualResetEvent(False)
+            ui_work.Add(Sub()
+                            Try
+                                body()
+                            Catch e As Exception
+                                failure = ExceptionDispatchInfo.Capture(e)
+                            End Try
+                            done.Set()
+                        End Sub)
+            done.WaitOne()
+        End Using
+        If failure IsNot Nothing Then
+            failure.Throw()
+        End If
+    End Sub
 
     ''' <summary>
     ''' Keeps the forms of this thread running until cond holds; False when time runs out.
@@ -44,12 +82,13 @@ Module Lab
     End Function
 
     ''' <summary>
-    ''' Closes the main window, then lets go of the sockets that its stopped threads leave open, as
-    ''' the end of the process does: here several main windows share one process.
+    ''' Closes a window and lets the calls it left queued run; then lets go of the sockets that the
+    ''' stopped threads of a main window leave open, as the end of the process does: here several
+    ''' main windows share one process.
     ''' </summary>
     Sub Shut(ByVal f As Form)
         f.Close()
-        Thread.Sleep(500)
+        WaitFor(Function() False, 1)
         GC.Collect()
         GC.WaitForPendingFinalizers()
     End Sub
