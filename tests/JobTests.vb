@@ -43,46 +43,35 @@ Public Class JobTests
 
     <Fact>
     Sub Job2_FindsAndListsTheUnits()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
-                Assert.Equal("|10.77.0.11|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000011", Cells(f, TX))
-                Assert.Equal("|10.77.0.12|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000012", Cells(f, RX))
-                Assert.Equal({"Transmitter: 2", "Receiver: 2", "Total: 4"}, {f.lblTransmitter.Text, f.lblReceiver.Text, f.lbl_total.Text})
-            Finally
-                Shut(f)
-            End Try
+        WithMain(Sub(f)
+            Assert.Equal("|10.77.0.11|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000011", Cells(f, TX))
+            Assert.Equal("|10.77.0.12|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000012", Cells(f, RX))
+            Assert.Equal({"Transmitter: 2", "Receiver: 2", "Total: 4"}, {f.lblTransmitter.Text, f.lblReceiver.Text, f.lbl_total.Text})
         End Sub)
     End Sub
 
     <Fact>
     Sub Job3_OlderUnits()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
-                ' On the PC's subnet the details are read through a login.
-                Assert.Equal("|10.77.0.13|Multicast|N|Y|Type1, 115200bps|A6.2.0|024B56000013", Cells(f, OLD_RX))
-                ' On another subnet: IP and version only, and no dialog.
-                Assert.Equal("|10.78.0.21|||||A6.2.0|", Cells(f, FAR_TX))
-                Dim opened As Boolean = False
-                Using Answer(Of Detail)(Sub(d)
-                                            opened = True
-                                            d.btnCancel.PerformClick()
-                                        End Sub)
-                    DoubleClick(f.dgvTx, Row(f, FAR_TX).Index)
-                End Using
-                Assert.False(opened)
-            Finally
-                Shut(f)
-            End Try
+        WithMain(Sub(f)
+            ' On the PC's subnet the details are read through a login.
+            Assert.Equal("|10.77.0.13|Multicast|N|Y|Type1, 115200bps|A6.2.0|024B56000013", Cells(f, OLD_RX))
+            ' On another subnet: IP and version only, and no dialog.
+            Assert.Equal("|10.78.0.21|||||A6.2.0|", Cells(f, FAR_TX))
+            Dim opened As Boolean = False
+            Using Answer(Of Detail)(Sub(d)
+                                        opened = True
+                                        d.btnCancel.PerformClick()
+                                    End Sub)
+                DoubleClick(f.dgvTx, Row(f, FAR_TX).Index)
+            End Using
+            Assert.False(opened)
         End Sub)
     End Sub
 
     <Fact>
     Sub Job4_SilentUnitLeavesAndComesBack()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
+        Try
+            WithMain(Sub(f)
                 f.btnPreview.PerformClick()
                 Dim slot As Func(Of Boolean) = Function() CheckBonjour.frmPreview.Controls.OfType(Of Label).Any(Function(l) l.Text.EndsWith("Tx: 10.77.0.11"))
                 Assert.True(slot())
@@ -92,18 +81,16 @@ Public Class JobTests
                 Assert.False(slot())
                 Silence(TX, False)
                 Assert.True(WaitFor(Function() Row(f, TX) IsNot Nothing And slot()), "it comes back")
-            Finally
-                Silence(TX, False)
-                Shut(f)
-            End Try
-        End Sub)
+            End Sub)
+        Finally
+            Silence(TX, False)
+        End Try
     End Sub
 
     <Fact>
     Sub Job5_DetailSaveWritesAndReboots()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
+        Try
+            WithMain(Sub(f)
                 Answer(Of Detail)(Sub(d)
                                       Assert.Equal({"", "Multicast", "00", "00"}, {d.txtDeviceName.Text, d.cmbCastingMode.Text, d.txtMulticastIP2.Text, d.txtMulticastIP3.Text})
                                       d.txtDeviceName.Text = "Desk 1"
@@ -113,91 +100,70 @@ Public Class JobTests
                 DoubleClick(f.dgvTx, Row(f, TX).Index)
                 Assert.Null(Row(f, TX))
                 Assert.True(WaitFor(Function() Cells(f, TX) = "Desk 1|10.77.0.11|Unicast|N|Y|Type1, 115200bps|A7.1.0|024B56000011", 30), "it comes back with the new values")
-            Finally
-                Shut(f)
-                Unit(TX).reset_to_default()
-            End Try
-        End Sub)
+            End Sub)
+        Finally
+            Unit(TX).reset_to_default()
+        End Try
     End Sub
 
     <Fact>
     Sub Job6_FactoryDefault()
-        OnUi(Sub()
-            Dim u As device = Unit(RX)
-            u.set_section("en_video_wall", "y", False)
-            u.save(False)
-            Dim f As AV950Setting = OpenMain()
-            Try
-                Assert.Equal("Y", Row(f, RX).Cells(3).Value)
-                Answer(Of Form)(Sub(m) Click(m, "Yes"), "Factory Default")
-                Answer(Of Detail)(Sub(d) d.btnFactory.PerformClick())
-                DoubleClick(f.dgvRx, Row(f, RX).Index)
-                Assert.Null(Row(f, RX))
-                Assert.True(WaitFor(Function() Cells(f, RX) = "|10.77.0.12|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000012", 30), "it comes back with factory values")
-            Finally
-                Shut(f)
-            End Try
+        Dim u As device = Unit(RX)
+        u.set_section("en_video_wall", "y", False)
+        u.save(False)
+        WithMain(Sub(f)
+            Assert.Equal("Y", Row(f, RX).Cells(3).Value)
+            Answer(Of Form)(Sub(m) Click(m, "Yes"), "Factory Default")
+            Answer(Of Detail)(Sub(d) d.btnFactory.PerformClick())
+            DoubleClick(f.dgvRx, Row(f, RX).Index)
+            Assert.Null(Row(f, RX))
+            Assert.True(WaitFor(Function() Cells(f, RX) = "|10.77.0.12|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000012", 30), "it comes back with factory values")
         End Sub)
     End Sub
 
     <Fact>
     Sub Job7_PreviewShowsEachTx()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
-                f.btnPreview.PerformClick()
-                Assert.True(WaitFor(Function() Shows(CheckBonjour.frmPreview, (Row(f, TX).Index + 1) & ". Tx: 10.77.0.11")))
-            Finally
-                Shut(f)
-            End Try
+        WithMain(Sub(f)
+            f.btnPreview.PerformClick()
+            Assert.True(WaitFor(Function() Shows(CheckBonjour.frmPreview, (Row(f, TX).Index + 1) & ". Tx: 10.77.0.11")))
         End Sub)
     End Sub
 
     <Fact>
     Sub Job8_RowMenu()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
-                RightClick(f.dgvTx, RowY(f.dgvTx, Row(f, TX).Index))
-                Assert.True(f.mnuCell.Visible)
-                Assert.Equal("Tx 10.77.0.11", f.mnuItemTitle.Text)
-                Choose(f, f.mnuItemPreivew)
-                Assert.True(WaitFor(Function() f.OwnedForms.OfType(Of Preview).Any(Function(p) Shows(p, "1. Tx: 10.77.0.11"))), "a preview of that TX alone")
-                Dim title As String = Nothing
-                Answer(Of Detail)(Sub(d)
-                                      title = d.Text
-                                      d.btnCancel.PerformClick()
-                                  End Sub)
-                RightClick(f.dgvRx, RowY(f.dgvRx, Row(f, RX).Index))
-                Assert.Equal("Rx 10.77.0.12", f.mnuItemTitle.Text)
-                Choose(f, f.mnuItemDetail)
-                Assert.Equal("RX: 10.77.0.12", title)
-                f.mnuCell.Close()
-                RightClick(f.dgvRx, f.dgvRx.Height - 5)
-                Assert.False(f.mnuCell.Visible)
-            Finally
-                Shut(f)
-            End Try
+        WithMain(Sub(f)
+            RightClick(f.dgvTx, RowY(f.dgvTx, Row(f, TX).Index))
+            Assert.True(f.mnuCell.Visible)
+            Assert.Equal("Tx 10.77.0.11", f.mnuItemTitle.Text)
+            Choose(f, f.mnuItemPreivew)
+            Assert.True(WaitFor(Function() f.OwnedForms.OfType(Of Preview).Any(Function(p) Shows(p, "1. Tx: 10.77.0.11"))), "a preview of that TX alone")
+            Dim title As String = Nothing
+            Answer(Of Detail)(Sub(d)
+                                  title = d.Text
+                                  d.btnCancel.PerformClick()
+                              End Sub)
+            RightClick(f.dgvRx, RowY(f.dgvRx, Row(f, RX).Index))
+            Assert.Equal("Rx 10.77.0.12", f.mnuItemTitle.Text)
+            Choose(f, f.mnuItemDetail)
+            Assert.Equal("RX: 10.77.0.12", title)
+            f.mnuCell.Close()
+            RightClick(f.dgvRx, f.dgvRx.Height - 5)
+            Assert.False(f.mnuCell.Visible)
         End Sub)
     End Sub
 
     <Fact>
     Sub Job9_ClosingTheMainWindowClosesThePreviews()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Dim previews As New List(Of Preview)
-            Try
-                f.btnPreview.PerformClick()
-                previews.Add(CheckBonjour.frmPreview)
-                RightClick(f.dgvTx, RowY(f.dgvTx, Row(f, TX).Index))
-                Choose(f, f.mnuItemPreivew)
-                previews.AddRange(f.OwnedForms.OfType(Of Preview))
-                Assert.Equal(2, previews.Count)
-            Finally
-                Shut(f)
-            End Try
-            Assert.True(previews.All(Function(p) p.IsDisposed))
-            Assert.Null(CheckBonjour.frmPreview)
+        Dim previews As New List(Of Preview)
+        WithMain(Sub(f)
+            f.btnPreview.PerformClick()
+            previews.Add(CheckBonjour.frmPreview)
+            RightClick(f.dgvTx, RowY(f.dgvTx, Row(f, TX).Index))
+            Choose(f, f.mnuItemPreivew)
+            previews.AddRange(f.OwnedForms.OfType(Of Preview))
         End Sub)
+        Assert.Equal(2, previews.Count)
+        Assert.True(previews.All(Function(p) p.IsDisposed))
+        Assert.Null(CheckBonjour.frmPreview)
     End Sub
 End Class

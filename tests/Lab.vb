@@ -68,17 +68,20 @@ Module Lab
     End Function
 
     ''' <summary>
-    ''' The main window on the PC's first address, once it lists the four units.
+    ''' The main window on the PC's first address, once it lists the four units. Now and then Mono
+    ''' does not bring up a new main window in a process that hosted others before (the window's
+    ''' timer and calls from its threads stop); another one is then tried once.
     ''' </summary>
     Function OpenMain() As AV950Setting
-        Dim f As New AV950Setting(PC, "255.255.255.0")
-        f.Show()
-        Dim listed As Boolean = WaitFor(Function() f.dgvTx.Rows.Count + f.dgvRx.Rows.Count = 4 And f.status_txt.Text = "Ready.")
-        If Not listed Then
+        For attempt As Integer = 1 To 2
+            Dim f As New AV950Setting(PC, "255.255.255.0")
+            f.Show()
+            If WaitFor(Function() f.dgvTx.Rows.Count + f.dgvRx.Rows.Count = 4 And f.status_txt.Text = "Ready.") Then
+                Return f
+            End If
             Shut(f)
-        End If
-        Assert.True(listed, "the four units are listed")
-        Return f
+        Next
+        Throw New Xunit.Sdk.XunitException("the four units are not listed")
     End Function
 
     ''' <summary>
@@ -91,6 +94,20 @@ Module Lab
         WaitFor(Function() False, 1)
         GC.Collect()
         GC.WaitForPendingFinalizers()
+    End Sub
+
+    ''' <summary>
+    ''' Runs a test on the main window, on the forms' thread, and closes the window after it.
+    ''' </summary>
+    Sub WithMain(ByVal body As Action(Of AV950Setting))
+        OnUi(Sub()
+                 Dim f As AV950Setting = OpenMain()
+                 Try
+                     body(f)
+                 Finally
+                     Shut(f)
+                 End Try
+             End Sub)
     End Sub
 
     Function Row(ByVal f As AV950Setting, ByVal ip As String) As DataGridViewRow

@@ -19,31 +19,28 @@ Public Class RuleTests
 
     <Fact>
     Sub Device_ReadsTheThreeKindsOfValue_AndGetsNothingFromASilentUnit()
-        OnUi(Sub()
-            Dim u As device = Unit(RX)
-            Try
-                u.set_section("s0_baudrate", "9600-8n1", False)
-                u.set_section("custom_name", "Bob's RX", False)
-                Assert.Equal({"9600-8n1", "9600-8n1", "115200-8n1", "Bob's RX", ""},
-                             {u.get_section("s0_baudrate", GET_AUTO), u.get_section("s0_baudrate", GET_RW), u.get_section("s0_baudrate", GET_RO),
-                              u.get_section("custom_name", GET_AUTO), u.get_section("gatewayip", GET_RW)})
-            Finally
-                u.reset_to_default()
-            End Try
-            Silence(RX, True)
-            Try
-                Assert.Equal("", u.send_read("cat /etc/version", "/usr/local/bin # "))
-            Finally
-                Silence(RX, False)
-            End Try
-        End Sub)
+        Dim u As device = Unit(RX)
+        Try
+            u.set_section("s0_baudrate", "9600-8n1", False)
+            u.set_section("custom_name", "Bob's RX", False)
+            Assert.Equal({"9600-8n1", "9600-8n1", "115200-8n1", "Bob's RX", ""},
+                         {u.get_section("s0_baudrate", GET_AUTO), u.get_section("s0_baudrate", GET_RW), u.get_section("s0_baudrate", GET_RO),
+                          u.get_section("custom_name", GET_AUTO), u.get_section("gatewayip", GET_RW)})
+        Finally
+            u.reset_to_default()
+        End Try
+        Silence(RX, True)
+        Try
+            Assert.Equal("", u.send_read("cat /etc/version", "/usr/local/bin # "))
+        Finally
+            Silence(RX, False)
+        End Try
     End Sub
 
     <Fact>
     Sub Detail_NameAloneNeedsNoReboot_AndCancelChangesNothing()
-        OnUi(Sub()
-            Dim f As AV950Setting = OpenMain()
-            Try
+        Try
+            WithMain(Sub(f)
                 ' A7 sends it as an event, A6.2 writes and saves it through its telnet session.
                 For Each ip As String In {TX, OLD_RX}
                     Answer(Of Detail)(Sub(d)
@@ -63,12 +60,11 @@ Public Class RuleTests
                 DoubleClick(f.dgvTx, Row(f, TX).Index)
                 Assert.StartsWith("Name 10.77.0.11|10.77.0.11|Multicast|", Cells(f, TX))
                 Assert.Equal("y", Unit(TX).get_section("multicast_on", GET_AUTO))
-            Finally
-                Shut(f)
-                Unit(TX).reset_to_default()
-                Unit(OLD_RX).reset_to_default()
-            End Try
-        End Sub)
+            End Sub)
+        Finally
+            Unit(TX).reset_to_default()
+            Unit(OLD_RX).reset_to_default()
+        End Try
     End Sub
 
     Private Shared Function Dialog(ByVal mode As Integer, ByVal version As String, ByVal ParamArray values As String()) As Detail
