@@ -79,7 +79,6 @@ End Module
 ''' </summary>
 Class Unit
     Public Ip, Mask, Version, Mac, Name As String
-    Public Tx As Boolean
     Private linked As Boolean = True
     Private params As New Dictionary(Of String, Dictionary(Of String, String))
     Private saved As New Dictionary(Of String, Dictionary(Of String, String))
@@ -91,11 +90,10 @@ Class Unit
     Public Sub New(ByVal spec As String())
         Ip = spec(0)
         Mask = spec(1)
-        Tx = spec(2) = "tx"
         Version = spec(3)
         Mac = spec(4)
         Dim hex As String = Mac.Replace(":", "")
-        Name = IIf(Tx, "ast-gateway" & hex.Substring(8), "ast-client" & hex)
+        Name = IIf(spec(2) = "tx", "ast-gateway" & hex.Substring(8), "ast-client" & hex)
         saved("ro") = New Dictionary(Of String, String) From {
             {"custom_name", ""}, {"ip_mode", "autoip"}, {"ipaddr", ""}, {"netmask", ""}, {"gatewayip", ""},
             {"multicast_ip_prefix", "225.0"}, {"multicast_on", "y"}, {"en_video_wall", "n"}, {"no_usb", "n"},
