@@ -69,10 +69,15 @@ Public Class device
     End Function
 
     Private Function udp_send(ByVal command As String) As Integer
-        gMutex.WaitOne()
-        gSequenceID = CUShort((gSequenceID + 1) And &HFFFF)
-        Dim seq As Integer = gSequenceID
-        gMutex.ReleaseMutex()
+        Dim seq As Integer
+        ' Released in Finally: Preview aborts the thread that asks for its snapshots.
+        Try
+            gMutex.WaitOne()
+            gSequenceID = CUShort((gSequenceID + 1) And &HFFFF)
+            seq = gSequenceID
+        Finally
+            gMutex.ReleaseMutex()
+        End Try
         Dim b As Byte() = Encoding.UTF8.GetBytes("  " & command)
         b(0) = seq >> 8
         b(1) = seq And &HFF
