@@ -1289,6 +1289,7 @@ Public Class AV950Setting
         dgvTx_MouseDown(sender, e)
     End Sub
     Private Sub mnuCell_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles mnuCell.ItemClicked
+        mnuCell.Close()
         If e.ClickedItem Is mnuItemPreivew Then
             ShowPreview(MenuSelectedIP)
         ElseIf e.ClickedItem Is mnuItemDetail Then
@@ -1890,7 +1891,10 @@ Public Class AV950Setting
 
         e = New Detail(dev_list(ip))
         e.Tag = ip
-        If e.ShowDialog() <> Windows.Forms.DialogResult.OK Then
+        Dim result As DialogResult = e.ShowDialog()
+        ' Disposed now: a message box it owned must not lay it out when both are finalized at exit.
+        e.Dispose()
+        If result <> Windows.Forms.DialogResult.OK Then
             Exit Sub
         End If
 

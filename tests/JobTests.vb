@@ -114,8 +114,13 @@ Public Class JobTests
         WithMain(Sub(f)
             Assert.Equal("Y", Row(f, RX).Cells(3).Value)
             Answer(Of Form)(Sub(m) Click(m, "Yes"), "Factory Default")
-            Answer(Of Detail)(Sub(d) d.btnFactory.PerformClick())
+            Dim dialog As Detail = Nothing
+            Answer(Of Detail)(Sub(d)
+                                  dialog = d
+                                  d.btnFactory.PerformClick()
+                              End Sub)
             DoubleClick(f.dgvRx, Row(f, RX).Index)
+            Assert.True(dialog.IsDisposed, "no dialog is left for its message box to lay out at exit")
             Assert.Null(Row(f, RX))
             Assert.True(WaitFor(Function() Cells(f, RX) = "|10.77.0.12|Multicast|N|Y|Type1, 115200bps|A7.1.0|024B56000012", 30), "it comes back with factory values")
         End Sub)
@@ -146,7 +151,7 @@ Public Class JobTests
             Assert.Equal("Rx 10.77.0.12", f.mnuItemTitle.Text)
             Choose(f, f.mnuItemDetail)
             Assert.Equal("RX: 10.77.0.12", title)
-            f.mnuCell.Close()
+            Assert.False(f.mnuCell.Visible)
             RightClick(f.dgvRx, f.dgvRx.Height - 5)
             Assert.False(f.mnuCell.Visible)
         End Sub)
