@@ -206,7 +206,7 @@ Module Lab
     ''' </summary>
     Function WaitWindow(ByVal title As String) As Long
         Dim id As Long = 0
-        Assert.True(WaitFor(Function() Xdotool("search --name " & """" & title.Replace("(", ".").Replace(")", ".") & """").Split(ControlChars.Lf).Any(Function(w) w <> "" AndAlso Xdotool("getwindowname " & w) = title AndAlso Long.TryParse(w, id))), title)
+        Assert.True(WaitFor(Function() Xdotool("search --onlyvisible --name " & """" & title.Replace("(", ".").Replace(")", ".") & """").Split(ControlChars.Lf).Any(Function(w) w <> "" AndAlso Xdotool("getwindowname " & w) = title AndAlso Long.TryParse(w, id))), title)
         Return id
     End Function
 
