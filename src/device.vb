@@ -71,8 +71,8 @@ Public Class device
     Private Function udp_send(ByVal command As String) As Integer
         Dim seq As Integer
         ' Released in Finally: Preview aborts the thread that asks for its snapshots.
+        gMutex.WaitOne()
         Try
-            gMutex.WaitOne()
             gSequenceID = CUShort((gSequenceID + 1) And &HFFFF)
             seq = gSequenceID
         Finally
