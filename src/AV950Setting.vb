@@ -290,69 +290,81 @@ Public Class AV950Setting
         Do While Not b_stop
             i = 0
             del_c = 0
-            j = dev_list.Count - 1
-            ' j is the last index to visit. When an entry is removed, both i and j go back by one,
-            ' so the entry that slides into slot i is not skipped. The Count check ends the pass
-            ' if the list has become shorter than i.
-            Do While (i <= j)
-                If i >= dev_list.Count Then
-                    Exit Do
-                End If
-                Dim d As device = dev_list.GetByIndex(i)
-                SyncLock d
-                    ' del_c counts idle devices: not waiting (1), not loading (2), and not an
-                    ' online device in status 5. When it equals the number visited, no load is
-                    ' pending.
-                    If (d.Status <> 1) And (d.Status <> 2) And Not (d.Status = 5 And d.Online = True) Then
-                        del_c += 1
+            ' The whole pass holds dev_list, so the receivers cannot insert while the indices are
+            ' walked. j is the last index to visit. When an entry is removed, both i and j go back
+            ' by one, so the entry that slides into slot i is not skipped. The Count check ends the
+            ' pass if the list has become shorter than i.
+            SyncLock dev_list
+                j = dev_list.Count - 1
+                Do While (i <= j)
+                    If i >= dev_list.Count Then
+                        Exit Do
                     End If
-                    If (d.Status = 9 Or d.Status = 8 Or d.Status = 10) Then
-                        SyncLock dev_list
-                            dev_list.Remove(d.Ip)
-                        End SyncLock
-                        j -= 1
-                        i -= 1
-                    ElseIf (d.Status = 1) Then
-                        ' A device is loaded once, half a second after its first announcement.
-                        ' Moving it to 2 before queueing keeps the next pass from queueing it
-                        ' again, and t_load_device does nothing unless it still sees 2.
-                        If (DateAndTime.Timer - d.Time) > 0.5 Then
-                            d.Status = 2
-                            ThreadPool.QueueUserWorkItem(AddressOf t_load_device, d)
+                    Dim d As device = dev_list.GetByIndex(i)
+                    ' The row is shown or removed once the device lock is let go: the UI thread may
+                    ' be waiting for that lock, and Invoke waits for the UI thread.
+                    Dim b_show As Boolean = False
+                    Dim b_gone As Boolean = False
+                    SyncLock d
+                        ' del_c counts idle devices: not waiting (1), not loading (2), and not an
+                        ' online device in status 5. When it equals the number visited, no load is
+                        ' pending.
+                        If (d.Status <> 1) And (d.Status <> 2) And Not (d.Status = 5 And d.Online = True) Then
+                            del_c += 1
                         End If
-                    ElseIf (d.Status = 3) Then
-                        show_device(d)
-                        d.Status = 4
-                    ElseIf (d.Status = 4 Or d.Status = 5) Then
-                        Dim o_stat As Boolean = d.Online
-                        If Not (d.Status = 5 And o_stat) Then
-                            If (d.Ping_Times = 4) Then
-                                d.Ping_Times = 0
-                                Dim pooling As Object = d.Pooling_times
-                                If o_stat Then
-                                    If pooling = 4 Then
-                                        'remove device at UI
-                                        remove_device(d.Ip)
-                                        'set device status/online flag
-                                        d.Status = 10
-                                        d.Online = False
-                                    Else
-                                        d.Pooling_times += 1
+                        If (d.Status = 9 Or d.Status = 8 Or d.Status = 10) Then
+                            SyncLock dev_list
+                                dev_list.Remove(d.Ip)
+                            End SyncLock
+                            j -= 1
+                            i -= 1
+                        ElseIf (d.Status = 1) Then
+                            ' A device is loaded once, half a second after its first announcement.
+                            ' Moving it to 2 before queueing keeps the next pass from queueing it
+                            ' again, and t_load_device does nothing unless it still sees 2.
+                            If (DateAndTime.Timer - d.Time) > 0.5 Then
+                                d.Status = 2
+                                ThreadPool.QueueUserWorkItem(AddressOf t_load_device, d)
+                            End If
+                        ElseIf (d.Status = 3) Then
+                            b_show = True
+                            d.Status = 4
+                        ElseIf (d.Status = 4 Or d.Status = 5) Then
+                            Dim o_stat As Boolean = d.Online
+                            If Not (d.Status = 5 And o_stat) Then
+                                If (d.Ping_Times = 4) Then
+                                    d.Ping_Times = 0
+                                    Dim pooling As Object = d.Pooling_times
+                                    If o_stat Then
+                                        If pooling = 4 Then
+                                            'remove device at UI
+                                            b_gone = True
+                                            'set device status/online flag
+                                            d.Status = 10
+                                            d.Online = False
+                                        Else
+                                            d.Pooling_times += 1
+                                        End If
+                                    ElseIf pooling = 0 Then
+                                        'reset udp socket
+                                        d.get_socket(True)
+                                        d.Status = 1
+                                        d.Time = DateAndTime.Timer
                                     End If
-                                ElseIf pooling = 0 Then
-                                    'reset udp socket
-                                    d.get_socket(True)
-                                    d.Status = 1
-                                    d.Time = DateAndTime.Timer
+                                Else
+                                    d.Ping_Times += 1
                                 End If
-                            Else
-                                d.Ping_Times += 1
                             End If
                         End If
+                    End SyncLock
+                    If b_show Then
+                        show_device(d)
+                    ElseIf b_gone Then
+                        remove_device(d.Ip)
                     End If
-                End SyncLock
-                i += 1
-            Loop
+                    i += 1
+                Loop
+            End SyncLock
             ' j + 1 is the number of entries visited after removals. When every one of them is
             ' idle, the status returns to Ready. The save buttons come back only if there is at
             ' least one device.
@@ -417,16 +429,17 @@ Public Class AV950Setting
 
                 ip1 = r.Address.ToString()
                 ' The datagram is decoded with code page 950. The text after "s_", up to 20
-                ' characters and cut at the first NUL, becomes NowStatus.
+                ' characters and cut at the first NUL, becomes NowStatus; without "s_" it is empty.
+                ' Without "ast" there is no name, and the datagram is skipped.
                 Dim sss As String = System.Text.Encoding.GetEncoding(950).GetString(b)
                 y = sss.IndexOf("s_")
-                str1 = Trim(Mid(sss, y + 1, 20))
+                str1 = If(y < 0, "", Trim(Mid(sss, y + 1, 20)))
                 y = str1.IndexOf(vbNullChar)
                 If y > -1 Then
                     str1 = Mid(str1, 1, y)
                 End If
                 y = sss.IndexOf("ast")
-                sname = Mid(sss, y + 1)
+                sname = If(y < 0, "", Mid(sss, y + 1))
                 y = sname.IndexOf("-")
                 If (y > 0) And ip1.Length > 0 Then
                     udpnodeCount += 1
@@ -640,7 +653,8 @@ Public Class AV950Setting
             End If
         Loop
         Try
-            If b_bonjour Then
+            udpb.Close()
+            If udpclient1 IsNot Nothing Then
                 udpclient1.Close()
             End If
         Catch ex As Exception
@@ -843,7 +857,7 @@ Public Class AV950Setting
 
     ''' <summary>
     ''' Adds a row for a freshly loaded device. Invoke blocks, so pooling_timer waits here until the
-    ''' UI thread has added the row; status 3 moves to 4 only after that.
+    ''' UI thread has added the row, before its next pass.
     ''' </summary>
     Private Sub show_device(ByVal d As Object)
         If b_stop Then

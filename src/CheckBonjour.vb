@@ -14,8 +14,11 @@ Module CheckBonjour
         If Not JDEBUG Then Return
         ' The mutex keeps appends from separate threads from interleaving.
         jlock.WaitOne()
-        System.IO.File.AppendAllText("d:\log.txt", msg & vbCrLf)
-        jlock.ReleaseMutex()
+        Try
+            System.IO.File.AppendAllText("d:\log.txt", msg & vbCrLf)
+        Finally
+            jlock.ReleaseMutex()
+        End Try
     End Sub
 
 
@@ -40,7 +43,10 @@ Module CheckBonjour
             Dim unicastsIp As System.Net.NetworkInformation.UnicastIPAddressInformationCollection = aNic.GetIPProperties.UnicastAddresses
             For Each IPinfo In unicastsIp
                 If Not IPinfo.Address.ToString.Equals("127.0.0.1") Then
-                    MCAST_IP = IPinfo.Address.ToString
+                    ' Only an IPv4 address is taken, as the NIC dialog lists IPv4 alone.
+                    If IPinfo.Address.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
+                        MCAST_IP = IPinfo.Address.ToString
+                    End If
                     count += 1
                 End If
             Next
@@ -50,7 +56,7 @@ Module CheckBonjour
         ' otherwise.
         MCAST_MASK = "255.255.255.0"
 
-        If count = 0 Then
+        If MCAST_IP Is Nothing Then
             MsgBox("You have no NIC. This program will be terminated.")
             End
         ElseIf count > 1 Then

@@ -504,10 +504,10 @@ Public Class Detail
                         detail_list("conn_method") = "0"
                     Case 1 ' Multicast IP
                         If cmbCastingMode.SelectedIndex = 0 Then ' multicast
-                            detail_list("conn_method") = "0"
-                        Else ' unicast
                             detail_list("conn_method") = "M"
                             detail_list("hostname_mul") = hostname_mul
+                        Else ' unicast
+                            detail_list("conn_method") = "0"
                         End If
                     Case 2
                         detail_list("conn_method") = "1"
@@ -551,9 +551,11 @@ Public Class Detail
             detail_list("soip_type2") = "y"
         End If
 
-        ' Puts back the "-8n1" suffix that Load stripped. When no rate is selected, this writes
-        ' "-8n1" alone.
-        detail_list("s0_baudrate") = cmbBaudrate.Text + "-8n1"
+        ' Puts back the "-8n1" suffix that Load stripped. When no rate is selected, the loaded
+        ' value stays.
+        If cmbBaudrate.SelectedIndex >= 0 Then
+            detail_list("s0_baudrate") = cmbBaudrate.Text + "-8n1"
+        End If
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

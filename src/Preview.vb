@@ -180,13 +180,13 @@ Public Class Preview
                     SyncLock (snap_list)
                         snap_list.Remove(ip)
                     End SyncLock
+                    For i = 0 To snap_list.Count - 1
+                        snap = snap_list.GetByIndex(i)
+                        If snap.Index > 0 And snap.Index > j Then
+                            snap.SetIndex(snap.Index - 1)
+                        End If
+                    Next
                 End If
-                For i = 0 To snap_list.Count - 1
-                    snap = snap_list.GetByIndex(i)
-                    If snap.Index > 0 And snap.Index > j Then
-                        snap.SetIndex(snap.Index - 1)
-                    End If
-                Next
             Catch ex As Exception
 
             End Try
@@ -221,6 +221,7 @@ Public Class Preview
             Try
                 readBytes = sktSnapshot.ReceiveFrom(readBuffer, ipepSnapshotFrom)
             Catch ex As Exception
+                readBytes = 0
             End Try
 
             If readBytes < 4 Then
@@ -228,8 +229,11 @@ Public Class Preview
             End If
             sender_ip = ipepSnapshotFrom.Address.ToString()
             Try
-                If snap_list.Contains(sender_ip) Then
+                ' Read under the lock that AddSnapshot and RemoveSnapshot write under.
+                SyncLock (snap_list)
                     snap = snap_list.Item(sender_ip)
+                End SyncLock
+                If snap IsNot Nothing Then
                     ' Header is two big-endian 16-bit values. Bytes 00 05 00 02 give frame 5,
                     ' chunk 2. Chunk 0 starts a frame, 1..n follow in order, and 65535 ends it.
                     dword1 = (readBuffer(0) * 256 + readBuffer(1))         ' frame no
@@ -294,7 +298,9 @@ Public Class Preview
             If evtSignal.WaitOne(50) Then
                 Try
                     For i = 0 To snap_list.Count - 1
-                        snap = snap_list.GetByIndex(i)
+                        SyncLock (snap_list)
+                            snap = snap_list.GetByIndex(i)
+                        End SyncLock
                         ' At most one frame per transmitter is shown per pass.
                         If snap.bmpQueue.Count > 0 Then
                             Dim bArray() As Byte
@@ -320,7 +326,9 @@ Public Class Preview
                         If b_stop Then
                             Exit Sub
                         End If
-                        snap = snap_list.GetByIndex(i)
+                        SyncLock (snap_list)
+                            snap = snap_list.GetByIndex(i)
+                        End SyncLock
                         snap.OneSnapshot()
                         Thread.Sleep(20)
                         i += 1
@@ -339,9 +347,16 @@ Public Class Preview
     End Sub
 
     Private Sub show_image(ByRef s As Snapshot, ByRef m As MemoryStream)
+        Dim old As Image = s.Image.Image
 
         ' A copy, because the stream is closed below and an image read from a stream needs it.
-        s.Image.Image = New Bitmap(Image.FromStream(m))
+        ' The image read and the one shown before are let go.
+        Using src As Image = Image.FromStream(m)
+            s.Image.Image = New Bitmap(src)
+        End Using
+        If old IsNot Nothing Then
+            old.Dispose()
+        End If
         m.Dispose()
     End Sub
 End Class

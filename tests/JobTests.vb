@@ -76,6 +76,18 @@ Public Class JobTests
                 Dim slot As Func(Of Boolean) = Function() CheckBonjour.frmPreview.Controls.OfType(Of Label).Any(Function(l) l.Text.EndsWith("Tx: 10.77.0.11"))
                 Assert.True(slot())
                 Silence(TX, True)
+                ' When its row is to go, the forms' thread takes the unit's lock, as the Detail
+                ' dialog's Save does: the pooling thread must not hold it while it waits for them.
+                ' The pass before lets its own calls to the forms through; the next one removes it.
+                Dim d As device = CType(GetType(AV950Setting).GetField("dev_list", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), SortedList)(TX)
+                Assert.True(WaitFor(Function() d.Ping_Times = 4 And d.Pooling_times = 4, 45))
+                For k As Integer = 1 To 10
+                    Application.DoEvents()
+                    Thread.Sleep(50)
+                Next
+                Thread.Sleep(2000)
+                Assert.True(Monitor.TryEnter(d, 3000), "no deadlock")
+                Monitor.Exit(d)
                 Assert.True(WaitFor(Function() Row(f, TX) Is Nothing, 45), "the silent unit leaves")
                 Assert.Equal({"Transmitter: 1", "Total: 3"}, {f.lblTransmitter.Text, f.lbl_total.Text})
                 Assert.False(slot())
@@ -89,6 +101,8 @@ Public Class JobTests
 
     <Fact>
     Sub Job5_DetailSaveWritesAndReboots()
+        Unit(TX).set_section("s0_baudrate", "230400-8n1", False)
+        Unit(TX).save(False)
         Try
             WithMain(Sub(f)
                 Answer(Of Detail)(Sub(d)
@@ -99,7 +113,8 @@ Public Class JobTests
                                   End Sub)
                 DoubleClick(f.dgvTx, Row(f, TX).Index)
                 Assert.Null(Row(f, TX))
-                Assert.True(WaitFor(Function() Cells(f, TX) = "Desk 1|10.77.0.11|Unicast|N|Y|Type1, 115200bps|A7.1.0|024B56000011", 30), "it comes back with the new values")
+                ' A baud rate that the dialog does not list stays as it is.
+                Assert.True(WaitFor(Function() Cells(f, TX) = "Desk 1|10.77.0.11|Unicast|N|Y|Type1, 230400bps|A7.1.0|024B56000011", 30), "it comes back with the new values")
             End Sub)
         Finally
             Unit(TX).reset_to_default()
@@ -131,6 +146,11 @@ Public Class JobTests
         WithMain(Sub(f)
             f.btnPreview.PerformClick()
             Assert.True(WaitFor(Function() Shows(CheckBonjour.frmPreview, (Row(f, TX).Index + 1) & ". Tx: 10.77.0.11")))
+            ' Each new picture lets the one before it go.
+            Dim box As PictureBox = CheckBonjour.frmPreview.Controls.OfType(Of PictureBox).Single()
+            Dim first As Image = box.Image
+            Assert.True(WaitFor(Function() box.Image IsNot first))
+            Assert.Throws(Of ArgumentException)(Function() first.Width)
         End Sub)
     End Sub
 

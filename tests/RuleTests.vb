@@ -12,7 +12,18 @@ Public Class RuleTests
             Using mdns As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
                 mdns.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
                 mdns.Bind(New IPEndPoint(IPAddress.Parse(PC), 5353))
-                Shut(OpenMain())
+                Dim f As AV950Setting = OpenMain()
+                Try
+                    ' A datagram on the answers' port without the status and name markers is
+                    ' passed over: the answers to the probes after it are still heard.
+                    Using s As New UdpClient(New IPEndPoint(IPAddress.Parse("10.77.0.2"), 0))
+                        s.Send({1, 2, 3, 4}, 4, PC, 3334)
+                    End Using
+                    WaitFor(Function() False, 4)
+                    Assert.True(WaitFor(Function() Not f.Label2.Text.StartsWith("UDP:0,"), 5))
+                Finally
+                    Shut(f)
+                End Try
             End Using
         End Sub)
     End Sub
@@ -112,6 +123,12 @@ Public Class RuleTests
             d.txtTXIP.Text = "10.77.0.21"
             d.btnSave.PerformClick()
             Assert.Equal({"2", "10.77.0.21"}, {d.detail_list("conn_method"), d.detail_list("conn_txip")})
+            ' A7: Multicast IP under multicast keeps the ID.
+            d = Dialog(2, "A7.1.0", "conn_method=M", "hostname_mul=1234")
+            Assert.Equal({"Multicast IP", "12", "34"}, {d.cmbConnMethod.Text, d.txtMulticastIP2.Text, d.txtMulticastIP3.Text})
+            d.txtMulticastIP3.Text = "56"
+            d.btnSave.PerformClick()
+            Assert.Equal({"M", "1256"}, {d.detail_list("conn_method"), d.detail_list("hostname_mul")})
             d = Dialog(2, "A7.1.0", "multicast_on=n", "conn_method=2")
             d.cmbCastingMode.SelectedIndex = 0
             Assert.Equal("First Available", d.cmbConnMethod.Text)
