@@ -7,25 +7,20 @@ Public Class RuleTests
 
     <Fact>
     Sub Discovery_ThroughProbesAlone()
-        OnUi(Sub()
-            ' With the mDNS port taken, the program falls back to the probes to 225.1.0.0:3333.
-            Using mdns As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-                mdns.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
-                mdns.Bind(New IPEndPoint(IPAddress.Parse(PC), 5353))
-                Dim f As AV950Setting = OpenMain()
-                Try
-                    ' A datagram on the answers' port without the status and name markers is
-                    ' passed over: the answers to the probes after it are still heard.
-                    Using s As New UdpClient(New IPEndPoint(IPAddress.Parse("10.77.0.2"), 0))
-                        s.Send({1, 2, 3, 4}, 4, PC, 3334)
-                    End Using
-                    WaitFor(Function() False, 4)
-                    Assert.True(WaitFor(Function() Not f.Label2.Text.StartsWith("UDP:0,"), 5))
-                Finally
-                    Shut(f)
-                End Try
-            End Using
-        End Sub)
+        ' With the mDNS port taken, the program falls back to the probes to 225.1.0.0:3333.
+        Using mdns As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+            mdns.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
+            mdns.Bind(New IPEndPoint(IPAddress.Parse(PC), 5353))
+            WithMain(Sub(f)
+                ' A datagram on the answers' port without the status and name markers is passed
+                ' over: the answers to the probes after it are still heard.
+                Using s As New UdpClient(New IPEndPoint(IPAddress.Parse("10.77.0.2"), 0))
+                    s.Send({1, 2, 3, 4}, 4, PC, 3334)
+                End Using
+                WaitFor(Function() False, 4)
+                Assert.True(WaitFor(Function() Not f.Label2.Text.StartsWith("UDP:0,"), 5))
+            End Sub)
+        End Using
     End Sub
 
     <Fact>
