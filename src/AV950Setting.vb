@@ -824,7 +824,7 @@ Public Class AV950Setting
                 ' The MAC is shown without colons: 00:11:22:33:44:55 becomes 001122334455.
                 tmp_s(7) = d.detail_list("ethaddr").Replace(":", "")
             End If
-            If d.Mode = 1 Then
+            If d.Mode = MODE_HOST Then
                 Do While i <= (dgvTx.Rows.Count - 1)
                     If ip.Equals(dgvTx.Rows(i).Tag) Then
                         o = dgvTx.Rows(i)
@@ -900,7 +900,7 @@ Public Class AV950Setting
             ' Mode 1, from a name containing "gateway", goes to the transmitter table and gets a
             ' preview snapshot at the same row index. Every other Mode, including one never set,
             ' goes to the receiver table.
-            If mm.Mode = 1 Then
+            If mm.Mode = MODE_HOST Then
                 tshowed_n += 1
                 TextBox1.Text &= mm.Ip + vbCrLf
                 o = dgvTx.Rows.Add(New Object() {tmp_s(0), tmp_s(1), tmp_s(2), tmp_s(3), tmp_s(4), tmp_s(5), tmp_s(6), tmp_s(7)})
@@ -1326,9 +1326,9 @@ Public Class AV950Setting
 
         d.Multicast = True
         If d.Real_name.Contains("gateway") Then
-            d.Mode = 1
+            d.Mode = MODE_HOST
         ElseIf d.Real_name.Contains("client") Then
-            d.Mode = 2
+            d.Mode = MODE_CLIENT
         End If
         d.Service_name = simplify_servicename(d.Real_name)
         d.read_version()
@@ -1358,9 +1358,9 @@ Public Class AV950Setting
             set_button(False)
 
             If d.Real_name.Contains("gateway") Then
-                d.Mode = 1
+                d.Mode = MODE_HOST
             ElseIf d.Real_name.Contains("client") Then
-                d.Mode = 2
+                d.Mode = MODE_CLIENT
             End If
             d.Service_name = simplify_servicename(d.Real_name)
             d.read_version()
@@ -1384,9 +1384,9 @@ Public Class AV950Setting
             set_button(False)
 
             If d.Real_name.Contains("gateway") Then
-                d.Mode = 1
+                d.Mode = MODE_HOST
             ElseIf d.Real_name.Contains("client") Then
-                d.Mode = 2
+                d.Mode = MODE_CLIENT
             End If
             d.Service_name = simplify_servicename(d.Real_name)
 
@@ -1583,7 +1583,7 @@ Public Class AV950Setting
                             End If
 
 
-                            If d.get_section("en_video_wall", IIf(save_ro, 3, 1)) <> vw Then
+                            If d.get_section("en_video_wall", IIf(save_ro, GET_RO, GET_AUTO)) <> vw Then
                                 sl.Add("en_video_wall", vw)
                                 ' Turning the video wall on also writes web_ui_cfg.
                                 If vw.Equals("y") Then
@@ -1604,11 +1604,11 @@ Public Class AV950Setting
                             End If
 
 
-                            If d.get_section("multicast_on", IIf(save_ro, 3, 1)) <> sd Then
+                            If d.get_section("multicast_on", IIf(save_ro, GET_RO, GET_AUTO)) <> sd Then
                                 sl.Add("multicast_on", sd)
                                 ' share_usb follows multicast_on whenever the casting mode
                                 ' changes.
-                                If d.get_section("share_usb", IIf(save_ro, 3, 1)) <> sd Then
+                                If d.get_section("share_usb", IIf(save_ro, GET_RO, GET_AUTO)) <> sd Then
                                     sl.Add("share_usb", sd)
                                 End If
 
@@ -1618,7 +1618,7 @@ Public Class AV950Setting
 
                     If Me.Controls(ip).Controls.ContainsKey(ip & "_nousb_lbl") Then
                         If Me.Controls(ip).Controls(ip & "_nousb_lbl").Controls.ContainsKey(ip & "_nousb") Then
-                            If Not CType(Me.Controls(ip).Controls(ip & "_nousb_lbl").Controls(ip & "_nousb"), ComboBox).SelectedItem.Equals(UCase(d.get_section("no_usb", 1))) Then
+                            If Not CType(Me.Controls(ip).Controls(ip & "_nousb_lbl").Controls(ip & "_nousb"), ComboBox).SelectedItem.Equals(UCase(d.get_section("no_usb", GET_AUTO))) Then
                                 sl.Add("no_usb", LCase(CType(Me.Controls(ip).Controls(ip & "_nousb_lbl").Controls(ip & "_nousb"), ComboBox).SelectedItem))
                             End If
                         End If
@@ -1628,7 +1628,7 @@ Public Class AV950Setting
                         If Me.Controls(ip).Controls(ip & "_baudrate_lbl").Controls.ContainsKey(ip & "_baudrate") Then
                             ' The baud rate is typed without the suffix and stored with it:
                             ' "115200" is compared and saved as "115200-8n1".
-                            If Not (CType(Me.Controls(ip).Controls(ip & "_baudrate_lbl").Controls(ip & "_baudrate"), TextBox).Text & "-8n1").Equals(d.get_section("s0_baudrate", 1)) Then
+                            If Not (CType(Me.Controls(ip).Controls(ip & "_baudrate_lbl").Controls(ip & "_baudrate"), TextBox).Text & "-8n1").Equals(d.get_section("s0_baudrate", GET_AUTO)) Then
                                 sl.Add("s0_baudrate", CType(Me.Controls(ip).Controls(ip & "_baudrate_lbl").Controls(ip & "_baudrate"), TextBox).Text & "-8n1")
                             End If
                         End If
@@ -1653,7 +1653,7 @@ Public Class AV950Setting
                     If Me.Controls(ip).Controls.ContainsKey(ip & "_soip_type2_lbl") Then
 
                         If Me.Controls(ip).Controls(ip & "_soip_type2_lbl").Controls.ContainsKey(ip & "_soip_type2") Then
-                            If Not CType(Me.Controls(ip).Controls(ip & "_soip_type2_lbl").Controls(ip & "_soip_type2"), ComboBox).SelectedItem.Equals(UCase(d.get_section("soip_type2", 1))) Then
+                            If Not CType(Me.Controls(ip).Controls(ip & "_soip_type2_lbl").Controls(ip & "_soip_type2"), ComboBox).SelectedItem.Equals(UCase(d.get_section("soip_type2", GET_AUTO))) Then
                                 sl.Add("soip_type2", LCase(CType(Me.Controls(ip).Controls(ip & "_soip_type2_lbl").Controls(ip & "_soip_type2"), ComboBox).SelectedItem))
                             End If
                         End If
@@ -1662,7 +1662,7 @@ Public Class AV950Setting
                     If Me.Controls(ip).Controls.ContainsKey(ip & "_ipmode_lbl") Then
 
                         If Me.Controls(ip).Controls(ip & "_ipmode_lbl").Controls.ContainsKey(ip & "_ipmode") Then
-                            If Not CType(Me.Controls(ip).Controls(ip & "_ipmode_lbl").Controls(ip & "_ipmode"), ComboBox).SelectedItem.Equals(d.get_section("ip_mode", IIf(save_ro, 3, 1))) Then
+                            If Not CType(Me.Controls(ip).Controls(ip & "_ipmode_lbl").Controls(ip & "_ipmode"), ComboBox).SelectedItem.Equals(d.get_section("ip_mode", IIf(save_ro, GET_RO, GET_AUTO))) Then
                                 sl.Add("ip_mode", CType(Me.Controls(ip).Controls(ip & "_ipmode_lbl").Controls(ip & "_ipmode"), ComboBox).SelectedItem)
                             End If
                         End If
@@ -1689,10 +1689,10 @@ Public Class AV950Setting
                             End If
                         Else
 
-                            If Not d.get_section("ipaddr", IIf(save_ro, 3, 2)).Equals("") Then
+                            If Not d.get_section("ipaddr", IIf(save_ro, GET_RO, GET_RW)).Equals("") Then
                                 sl.Add("ipaddr", "")
                             End If
-                            If Not d.get_section("netmask", IIf(save_ro, 3, 2)).Equals("") Then
+                            If Not d.get_section("netmask", IIf(save_ro, GET_RO, GET_RW)).Equals("") Then
                                 sl.Add("netmask", "")
                             End If
 
@@ -1701,7 +1701,7 @@ Public Class AV950Setting
                     End If
 
                     ' Every save that is not a factory reset also forces reset_ch_on_boot to "n".
-                    If d.get_section("reset_ch_on_boot", IIf(save_ro, 3, 1)) <> "n" Then
+                    If d.get_section("reset_ch_on_boot", IIf(save_ro, GET_RO, GET_AUTO)) <> "n" Then
                         sl.Add("reset_ch_on_boot", "n")
                     End If
 
@@ -1780,7 +1780,7 @@ Public Class AV950Setting
 
 
             Dim o As device = dev_list.GetByIndex(i)
-            Dim a As String() = o.get_section("ethaddr", 3).Split(":"c)
+            Dim a As String() = o.get_section("ethaddr", GET_RO).Split(":"c)
             Dim b As Byte() = New Byte(3) {}
             b(0) = 10
             If a.Length = 6 Then

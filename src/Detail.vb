@@ -47,7 +47,7 @@ Public Class Detail
         detail_list.Add("no_soip", dev.detail_list("no_soip"))
         detail_list.Add("soip_type2", dev.detail_list("soip_type2"))
         detail_list.Add("s0_baudrate", dev.detail_list("s0_baudrate"))
-        If Mode = 1 Then
+        If Mode = MODE_HOST Then
             detail_list.Add("hostname_id", dev.detail_list("hostname_id"))
             Me.Text = "TX: " + dev.Ip
         Else
@@ -94,7 +94,7 @@ Public Class Detail
         End If
 
         cmbMulticastIP2.Items.Clear()
-        If Mode = 1 Then ' txd detail
+        If Mode = MODE_HOST Then ' txd detail
             ' Connection method, TX IP and channel select only apply to a receiver.
             Me.cmbConnMethod.Enabled = False
             Me.txtTXIP.Enabled = False
@@ -319,7 +319,7 @@ Public Class Detail
         If Me.cmbCastingMode.SelectedIndex = 0 Then
             Me.txtTXIP.Enabled = False
 
-            If Mode = 1 Then ' txd detail
+            If Mode = MODE_HOST Then ' txd detail
                 Me.cmbMulticastIP2.Enabled = True
                 Me.txtMulticastIP2.Enabled = True
                 Me.txtMulticastIP3.Enabled = True
@@ -345,7 +345,7 @@ Public Class Detail
             Me.txtMulticastIP2.Enabled = False
             Me.txtMulticastIP3.Enabled = False
 
-            If Mode <> 1 Then ' rxd detail
+            If Mode <> MODE_HOST Then ' rxd detail
                 If Me.cmbConnMethod.SelectedIndex = 1 Then
                     Me.cmbConnMethod.SelectedIndex = 0
                     Me.txtTXIP.Enabled = False
@@ -421,7 +421,7 @@ Public Class Detail
             detail_list("multicast_on") = "n"
         End If
 
-        If Mode = 1 Then ' txd detail
+        If Mode = MODE_HOST Then ' txd detail
             If Version < "A7" Then
                 hostname_id = cmbMulticastIP2.SelectedIndex.ToString
                 ' The typed part is left-padded and its last three characters are kept. For
