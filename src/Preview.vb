@@ -34,7 +34,7 @@ Public Class Preview
         Public Sub New(ByRef frm As Form, ByRef dev As device, ByVal Index As Integer)
 
             Me.dev = dev
-            Me.IP = dev.Ip.ToString()
+            Me.IP = dev.Ip
             Me.frm = frm
             Me.Index = Index
             frame_no = 0
@@ -42,9 +42,9 @@ Public Class Preview
             bmpLength = 0
 
             If String.IsNullOrEmpty(dev.detail_list.Item("custom_name").ToString()) Then
-                Me.Title.Text = String.Format("{0}. Tx: {1}", Index + 1, dev.Ip.ToString())
+                Me.Title.Text = String.Format("{0}. Tx: {1}", Index + 1, dev.Ip)
             Else
-                Me.Title.Text = String.Format("{0}. Tx: {1} ({2})", Index + 1, dev.detail_list.Item("custom_name").ToString(), dev.Ip.ToString())
+                Me.Title.Text = String.Format("{0}. Tx: {1} ({2})", Index + 1, dev.detail_list.Item("custom_name").ToString(), dev.Ip)
             End If
             Me.Title.AutoSize = True
             Me.Title.Font = New Font("Microsoft Sans Serif", 9.0!)
@@ -71,9 +71,9 @@ Public Class Preview
 
             Me.Index = Index
             If String.IsNullOrEmpty(dev.detail_list.Item("custom_name").ToString()) Then
-                Me.Title.Text = String.Format("{0}. Tx: {1}", Index + 1, dev.Ip.ToString())
+                Me.Title.Text = String.Format("{0}. Tx: {1}", Index + 1, dev.Ip)
             Else
-                Me.Title.Text = String.Format("{0}. Tx: {1} ({2})", Index + 1, dev.detail_list.Item("custom_name").ToString(), dev.Ip.ToString())
+                Me.Title.Text = String.Format("{0}. Tx: {1} ({2})", Index + 1, dev.detail_list.Item("custom_name").ToString(), dev.Ip)
             End If
             Me.Title.Top = 20 + (Index * (Me.Title.Height + Me.Image.Height + 20))
             Me.Title.Left = 10
@@ -146,13 +146,13 @@ Public Class Preview
 
         If Not b_stop Then
             Try
-                If snap_list.Contains(dev.Ip.ToString) Then
-                    snap = snap_list.Item(dev.Ip.ToString)
+                If snap_list.Contains(dev.Ip) Then
+                    snap = snap_list.Item(dev.Ip)
                     snap.SetIndex(Index)
                 Else
                     snap = New Snapshot(Me, dev, Index)
                     SyncLock (snap_list)
-                        snap_list.Add(dev.Ip.ToString(), snap)
+                        snap_list.Add(dev.Ip, snap)
                     End SyncLock
                 End If
                 snap.OneSnapshot()
@@ -199,7 +199,7 @@ Public Class Preview
         Dim ipepSnapshotFrom As IPEndPoint = New IPEndPoint(IPAddress.Any, 0)
         Dim sender_ip As String
         Dim snap As Snapshot
-        Dim dword1, dword2 As Integer
+        Dim frame, chunk As Integer
         Dim sktSnapshot As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
 
         Try
@@ -236,9 +236,9 @@ Public Class Preview
                 If snap IsNot Nothing Then
                     ' Header is two big-endian 16-bit values. Bytes 00 05 00 02 give frame 5,
                     ' chunk 2. Chunk 0 starts a frame, 1..n follow in order, and 65535 ends it.
-                    dword1 = (readBuffer(0) * 256 + readBuffer(1))         ' frame no
-                    dword2 = (readBuffer(2) * 256 + readBuffer(3))         ' seq no
-                    If dword2 = 65535 Then                                ' the last one
+                    frame = (readBuffer(0) * 256 + readBuffer(1))         ' frame no
+                    chunk = (readBuffer(2) * 256 + readBuffer(3))         ' seq no
+                    If chunk = 65535 Then                                ' the last one
                         ' seq_no above 0 means chunks were accepted with no gap or overflow since
                         ' the frame started.
                         If snap.seq_no > 0 Then                                  ' a valid frame
@@ -253,15 +253,15 @@ Public Class Preview
                         End If
                         Continue Do
                     End If
-                    If dword2 = 0 Then                                    ' a new frame
+                    If chunk = 0 Then                                    ' a new frame
                         snap.seq_no = 0
                         snap.bmpLength = 0
-                        snap.frame_no = dword1
+                        snap.frame_no = frame
                     Else                                                    ' a sub frame
                         ' A lost or reordered chunk discards the frame until the next chunk 0.
                         ' After chunks 0 and 1, seq_no is 2, so chunk 3 resets it. A seq_no of -1
                         ' never matches.
-                        If dword2 <> snap.seq_no Then
+                        If chunk <> snap.seq_no Then
                             snap.seq_no = 0                                ' bad frame
                             Continue Do
                         End If
