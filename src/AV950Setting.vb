@@ -90,12 +90,11 @@ Public Class AV950Setting
         tshowed_n = 0
         rshowed_n = 0
         ' Column table rows hold name, header text and width, with the width stored as a string.
-        ' The Type and Ver widths reuse _table_height (35) and _table_top_dif (55). 15 of the 16
-        ' rows are filled.
+        ' 15 of the 16 rows are filled.
         Dim j As Integer = 0
         tcell_name(j, 0) = "type"
         tcell_name(j, 1) = "Type"
-        tcell_name(j, 2) = _table_height
+        tcell_name(j, 2) = 35
         j += 1
         tcell_name(j, 0) = "mac"
         tcell_name(j, 1) = "Mac"
@@ -107,7 +106,7 @@ Public Class AV950Setting
         j += 1
         tcell_name(j, 0) = "ver"
         tcell_name(j, 1) = "Ver"
-        tcell_name(j, 2) = _table_top_dif
+        tcell_name(j, 2) = 55
         j += 1
         tcell_name(j, 0) = "sendmode"
         tcell_name(j, 1) = "Casting Mode"
@@ -157,7 +156,7 @@ Public Class AV950Setting
         j = 0
         rcell_name(j, 0) = "type"
         rcell_name(j, 1) = "Type"
-        rcell_name(j, 2) = _table_height
+        rcell_name(j, 2) = 35
         j += 1
         rcell_name(j, 0) = "mac"
         rcell_name(j, 1) = "Mac"
@@ -169,7 +168,7 @@ Public Class AV950Setting
         j += 1
         rcell_name(j, 0) = "ver"
         rcell_name(j, 1) = "Ver"
-        rcell_name(j, 2) = _table_top_dif
+        rcell_name(j, 2) = 55
         j += 1
         rcell_name(j, 0) = "sendmode"
         rcell_name(j, 1) = "Casting Mode"
@@ -269,7 +268,7 @@ Public Class AV950Setting
         End If
     End Sub
 
-    Private Sub AV950W_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub AV950Setting_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         b_bonjour = False
         t_udp_server = New Thread(AddressOf udp_server)
         t_udp_server.Start()
@@ -334,9 +333,8 @@ Public Class AV950Setting
                             If Not (d.Status = 5 And o_stat) Then
                                 If (d.Ping_Times = 4) Then
                                     d.Ping_Times = 0
-                                    Dim pooling As Object = d.Pooling_times
                                     If o_stat Then
-                                        If pooling = 4 Then
+                                        If d.Pooling_times = 4 Then
                                             'remove device at UI
                                             b_gone = True
                                             'set device status/online flag
@@ -345,7 +343,7 @@ Public Class AV950Setting
                                         Else
                                             d.Pooling_times += 1
                                         End If
-                                    ElseIf pooling = 0 Then
+                                    ElseIf d.Pooling_times = 0 Then
                                         'reset udp socket
                                         d.get_socket(True)
                                         d.Status = 1
@@ -409,11 +407,11 @@ Public Class AV950Setting
 
         Do While Not b_stop
             ' New Byte(512) holds 513 bytes. The unused tail stays zero and decodes to NUL
-            ' characters in sss.
+            ' characters in datagram.
             Dim b As Byte() = New Byte(512) {}
             Dim r As New System.Net.IPEndPoint(IPAddress.Any, 0)
             Dim ip1 As String
-            Dim sname, str1, cname As String
+            Dim sname, now_status, service_name As String
             Dim y As Integer
             Dim tmp_b As Boolean = True
             ' The 500 ms receive timeout makes the loop check b_stop at least twice a second. A
@@ -431,15 +429,15 @@ Public Class AV950Setting
                 ' The datagram is decoded with code page 950. The text after "s_", up to 20
                 ' characters and cut at the first NUL, becomes NowStatus; without "s_" it is empty.
                 ' Without "ast" there is no name, and the datagram is skipped.
-                Dim sss As String = System.Text.Encoding.GetEncoding(950).GetString(b)
-                y = sss.IndexOf("s_")
-                str1 = If(y < 0, "", Trim(Mid(sss, y + 1, 20)))
-                y = str1.IndexOf(vbNullChar)
+                Dim datagram As String = System.Text.Encoding.GetEncoding(950).GetString(b)
+                y = datagram.IndexOf("s_")
+                now_status = If(y < 0, "", Trim(Mid(datagram, y + 1, 20)))
+                y = now_status.IndexOf(vbNullChar)
                 If y > -1 Then
-                    str1 = Mid(str1, 1, y)
+                    now_status = Mid(now_status, 1, y)
                 End If
-                y = sss.IndexOf("ast")
-                sname = If(y < 0, "", Mid(sss, y + 1))
+                y = datagram.IndexOf("ast")
+                sname = If(y < 0, "", Mid(datagram, y + 1))
                 y = sname.IndexOf("-")
                 If (y > 0) And ip1.Length > 0 Then
                     udpnodeCount += 1
@@ -453,15 +451,15 @@ Public Class AV950Setting
                         y += 19
                     End If
                     sname = Mid(sname, 1, y)
-                    cname = get_servicename_by_realname(sname)
+                    service_name = get_servicename_by_realname(sname)
                     SyncLock dev_list
                         If Not dev_list.ContainsKey(ip1) Then
                             Dim d As New device(ip1, Me.ipLocalEndPoint, True)
                             d.Status = 1
                             d.Ip = ip1
-                            d.NowStatus = str1
+                            d.NowStatus = now_status
                             d.Real_name = sname
-                            d.Service_name = cname
+                            d.Service_name = service_name
                             d.Time = DateAndTime.Timer
                             d.Del = False
                             dev_list.Add(ip1, d)
@@ -469,8 +467,8 @@ Public Class AV950Setting
                         Else
                             dev_list(ip1).Pooling_times = 0
 
-                            If Not dev_list(ip1).NowStatus.Equals(str1) Then
-                                dev_list(ip1).NowStatus = str1
+                            If Not dev_list(ip1).NowStatus.Equals(now_status) Then
+                                dev_list(ip1).NowStatus = now_status
                             End If
                         End If
                     End SyncLock
@@ -492,13 +490,13 @@ Public Class AV950Setting
 
         Dim b_cnt As Integer
         Dim bc_name(16) As Byte
-        Dim bc_id(33) As Byte
+        Dim mdns_query(33) As Byte
         ' udpb is bound to the selected local address with port 0, so probes leave from that
         ' interface on a port the system picks.
         Dim udpb As System.Net.Sockets.UdpClient = New System.Net.Sockets.UdpClient(Me.ipLocalEndPoint)
         Dim udp_ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(System.Net.IPAddress.Parse("225.1.0.0"), 3333)
         Dim n, a As Integer
-        Dim b_buf(7) As Byte
+        Dim probe(7) As Byte
         Try
             Dim udp_mcast As System.Net.IPEndPoint = New System.Net.IPEndPoint(Me.ipLocalEndPoint.Address, 5353)
             udpclient1 = New UdpClient
@@ -520,28 +518,28 @@ Public Class AV950Setting
         bc_name(6) = 4
         bc_name(11) = 5
 
-        bc_id(0) = 0
-        bc_id(1) = 0
-        bc_id(2) = 0
-        bc_id(3) = 0
-        bc_id(4) = 0
-        bc_id(5) = 1
-        bc_id(6) = 0
-        bc_id(7) = 0
-        bc_id(8) = 0
-        bc_id(9) = 0
-        bc_id(10) = 0
-        bc_id(11) = 0
+        mdns_query(0) = 0
+        mdns_query(1) = 0
+        mdns_query(2) = 0
+        mdns_query(3) = 0
+        mdns_query(4) = 0
+        mdns_query(5) = 1
+        mdns_query(6) = 0
+        mdns_query(7) = 0
+        mdns_query(8) = 0
+        mdns_query(9) = 0
+        mdns_query(10) = 0
+        mdns_query(11) = 0
 
 
-        System.Array.Copy(bc_name, 0, bc_id, 12, 17)
-        bc_id(29) = 0
-        bc_id(30) = 0
-        bc_id(31) = 12
-        bc_id(32) = 0
-        bc_id(33) = 1
+        System.Array.Copy(bc_name, 0, mdns_query, 12, 17)
+        mdns_query(29) = 0
+        mdns_query(30) = 0
+        mdns_query(31) = 12
+        mdns_query(32) = 0
+        mdns_query(33) = 1
 
-        System.Array.Clear(b_buf, 0, b_buf.Length)
+        System.Array.Clear(probe, 0, probe.Length)
 
         ' n starts at 2, so the first pass is an mDNS round. b_cnt = -1 means a new query must be
         ' sent.
@@ -552,9 +550,9 @@ Public Class AV950Setting
             If n = 0 Then
                 n += 1
                 Try
-                    b_buf(6) = 0
+                    probe(6) = 0
                     udpb.Client.SetSocketOption(SocketOptionLevel.IP, SocketOptionName.MulticastTimeToLive, 64)
-                    udpb.Send(b_buf, 8, udp_ep)
+                    udpb.Send(probe, 8, udp_ep)
                     udpnodeCount = 0
                 Catch e As Exception
                 End Try
@@ -563,9 +561,9 @@ Public Class AV950Setting
             ElseIf n = 1 Then
                 n += 1
                 Try
-                    b_buf(6) = 128
+                    probe(6) = 128
                     udpb.Client.SetSocketOption(SocketOptionLevel.IP, SocketOptionName.MulticastTimeToLive, 1)
-                    udpb.Send(b_buf, 8, udp_ep)
+                    udpb.Send(probe, 8, udp_ep)
                     udpnodeCount = 0
                 Catch e As Exception
                 End Try
@@ -576,7 +574,7 @@ Public Class AV950Setting
                     If (b_cnt = -1) Then
                         b_cnt = 0
                         bonjourCount = 0
-                        udpclient1.Send(bc_id, 34, mc_ep)
+                        udpclient1.Send(mdns_query, 34, mc_ep)
                     End If
                     ' Poll waits up to 0.5 s. Six empty polls in a row, about 3 s, close the
                     ' round. A counted answer sets b_cnt back to 0 and so extends the round. A
@@ -593,28 +591,28 @@ Public Class AV950Setting
                         End If
                     Else
                         Dim udp_r As New System.Net.IPEndPoint(IPAddress.Any, 0)
-                        Dim udp_c As Object = udpclient1.Receive(udp_r)
+                        Dim answer As Byte() = udpclient1.Receive(udp_r)
                         ' An answer is dropped when it comes from this computer, is shorter than
                         ' 120 bytes, lacks the fixed header bytes, or does not have "_http" at
                         ' offset 13.
                         If udp_r.Address.Equals(Me.ipLocalEndPoint.Address) Then
                             'skip
-                        ElseIf udp_c.Length < 120 Then
+                        ElseIf answer.Length < 120 Then
                             'skip
-                        ElseIf udp_c(0) <> 0 Or udp_c(1) <> 0 Or udp_c(2) <> &H84 Or udp_c(3) <> 0 Or udp_c(6) <> 0 _
-                            Or udp_c(7) <> 4 Then
+                        ElseIf answer(0) <> 0 Or answer(1) <> 0 Or answer(2) <> &H84 Or answer(3) <> 0 Or answer(6) <> 0 _
+                            Or answer(7) <> 4 Then
                             'skip
-                        ElseIf System.Text.Encoding.Default().GetString(udp_c, 13, 5) <> "_http" Then
+                        ElseIf System.Text.Encoding.Default().GetString(answer, 13, 5) <> "_http" Then
                             'skip
                         Else
                             ' Byte 40 gives a length accepted only from 23 to 31. The name is read
                             ' from offset 49 with a - 8 bytes, so 27 gives 19 characters. It must
                             ' start with "ast" and contain a dash after position 0.
-                            a = udp_c(40)
+                            a = answer(40)
                             If a < 23 Or a > 31 Then
                                 'skip
                             Else
-                                Dim bn As String = System.Text.Encoding.Default().GetString(udp_c, 49, a - 8)
+                                Dim bn As String = System.Text.Encoding.Default().GetString(answer, 49, a - 8)
                                 If Mid(bn, 1, 3) <> "ast" Then
                                     'skip
                                 Else
@@ -727,7 +725,7 @@ Public Class AV950Setting
 
 
                 Dim mcast_ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(IPAddress.Any, 0)
-                Dim ms_packet As Object = ms.Receive(mcast_ep)
+                Dim ms_packet As Byte() = ms.Receive(mcast_ep)
                 If mcast_ep.Address.Equals(Me.ipLocalEndPoint.Address) Then
                     'skip
                 ElseIf ms_packet.Length < 120 Then
@@ -788,7 +786,7 @@ Public Class AV950Setting
         Dim d As device
         Dim i As Integer = 0
         Dim o As DataGridViewRow = Nothing
-        Dim tmp_s(9) As String
+        Dim cell_text(9) As String
 
 
         If dev_list.Contains(ip) Then
@@ -796,33 +794,33 @@ Public Class AV950Setting
             ' detail_list is read only for Valid devices, so an invalid one shows only IP and
             ' version.
             If Not d.Valid Then
-                tmp_s(0) = ""
-                tmp_s(1) = d.Ip
-                tmp_s(2) = ""
-                tmp_s(3) = ""
-                tmp_s(4) = ""
-                tmp_s(5) = ""
-                tmp_s(6) = d.Version
-                tmp_s(7) = ""
+                cell_text(0) = ""
+                cell_text(1) = d.Ip
+                cell_text(2) = ""
+                cell_text(3) = ""
+                cell_text(4) = ""
+                cell_text(5) = ""
+                cell_text(6) = d.Version
+                cell_text(7) = ""
             Else
-                tmp_s(0) = d.detail_list("custom_name")
-                tmp_s(1) = d.Ip
-                tmp_s(2) = IIf(d.detail_list("multicast_on") = "y", "Multicast", "Unicast")
-                tmp_s(3) = IIf(d.detail_list("en_video_wall") = "y", "Y", "N")
+                cell_text(0) = d.detail_list("custom_name")
+                cell_text(1) = d.Ip
+                cell_text(2) = IIf(d.detail_list("multicast_on") = "y", "Multicast", "Unicast")
+                cell_text(3) = IIf(d.detail_list("en_video_wall") = "y", "Y", "N")
                 ' The column shows whether USB is available, so no_usb = "n" shows "Y".
-                tmp_s(4) = IIf(d.detail_list("no_usb") = "n", "Y", "N")
+                cell_text(4) = IIf(d.detail_list("no_usb") = "n", "Y", "N")
                 If d.detail_list("no_soip") = "n" Then
-                    tmp_s(5) = IIf(d.detail_list("soip_type2") = "n", "Type1", "Type2")
+                    cell_text(5) = IIf(d.detail_list("soip_type2") = "n", "Type1", "Type2")
                     ' s0_baudrate is stored with its "-8n1" suffix: "115200-8n1" with soip_type2
                     ' "n" shows "Type1, 115200bps".
-                    tmp_s(5) &= ", " & d.detail_list("s0_baudrate").Replace("-8n1", "")
-                    tmp_s(5) &= "bps"
+                    cell_text(5) &= ", " & d.detail_list("s0_baudrate").Replace("-8n1", "")
+                    cell_text(5) &= "bps"
                 Else
-                    tmp_s(5) = "N"
+                    cell_text(5) = "N"
                 End If
-                tmp_s(6) = d.Version
+                cell_text(6) = d.Version
                 ' The MAC is shown without colons: 00:11:22:33:44:55 becomes 001122334455.
-                tmp_s(7) = d.detail_list("ethaddr").Replace(":", "")
+                cell_text(7) = d.detail_list("ethaddr").Replace(":", "")
             End If
             If d.Mode = MODE_HOST Then
                 Do While i <= (dgvTx.Rows.Count - 1)
@@ -843,14 +841,14 @@ Public Class AV950Setting
             End If
 
             If o IsNot Nothing Then
-                o.Cells(0).Value = tmp_s(0)
-                o.Cells(1).Value = tmp_s(1)
-                o.Cells(2).Value = tmp_s(2)
-                o.Cells(3).Value = tmp_s(3)
-                o.Cells(4).Value = tmp_s(4)
-                o.Cells(5).Value = tmp_s(5)
-                o.Cells(6).Value = tmp_s(6)
-                o.Cells(7).Value = tmp_s(7)
+                o.Cells(0).Value = cell_text(0)
+                o.Cells(1).Value = cell_text(1)
+                o.Cells(2).Value = cell_text(2)
+                o.Cells(3).Value = cell_text(3)
+                o.Cells(4).Value = cell_text(4)
+                o.Cells(5).Value = cell_text(5)
+                o.Cells(6).Value = cell_text(6)
+                o.Cells(7).Value = cell_text(7)
             End If
         End If
     End Sub
@@ -867,59 +865,59 @@ Public Class AV950Setting
             Dim d1 As New UpdateUICallBack(AddressOf show_device)
             Me.Invoke(d1, New Object() {d})
         Else
-            Dim mm As device = CType(d, device)
+            Dim dev As device = CType(d, device)
             Dim o As Integer = 0
-            Dim tmp_s(9) As String
+            Dim cell_text(9) As String
 
-            If Not mm.Valid Then
-                tmp_s(0) = ""
-                tmp_s(1) = mm.Ip
-                tmp_s(2) = ""
-                tmp_s(3) = ""
-                tmp_s(4) = ""
-                tmp_s(5) = ""
-                tmp_s(6) = mm.Version
-                tmp_s(7) = ""
+            If Not dev.Valid Then
+                cell_text(0) = ""
+                cell_text(1) = dev.Ip
+                cell_text(2) = ""
+                cell_text(3) = ""
+                cell_text(4) = ""
+                cell_text(5) = ""
+                cell_text(6) = dev.Version
+                cell_text(7) = ""
             Else
-                tmp_s(0) = mm.detail_list("custom_name")
-                tmp_s(1) = mm.Ip
-                tmp_s(2) = IIf(mm.detail_list("multicast_on") = "y", "Multicast", "Unicast")
-                tmp_s(3) = IIf(mm.detail_list("en_video_wall") = "y", "Y", "N")
-                tmp_s(4) = IIf(mm.detail_list("no_usb") = "n", "Y", "N")
-                If mm.detail_list("no_soip") = "n" Then
-                    tmp_s(5) = IIf(mm.detail_list("soip_type2") = "n", "Type1", "Type2")
-                    tmp_s(5) &= ", " & mm.detail_list("s0_baudrate").Replace("-8n1", "")
-                    tmp_s(5) &= "bps"
+                cell_text(0) = dev.detail_list("custom_name")
+                cell_text(1) = dev.Ip
+                cell_text(2) = IIf(dev.detail_list("multicast_on") = "y", "Multicast", "Unicast")
+                cell_text(3) = IIf(dev.detail_list("en_video_wall") = "y", "Y", "N")
+                cell_text(4) = IIf(dev.detail_list("no_usb") = "n", "Y", "N")
+                If dev.detail_list("no_soip") = "n" Then
+                    cell_text(5) = IIf(dev.detail_list("soip_type2") = "n", "Type1", "Type2")
+                    cell_text(5) &= ", " & dev.detail_list("s0_baudrate").Replace("-8n1", "")
+                    cell_text(5) &= "bps"
                 Else
-                    tmp_s(5) = "N"
+                    cell_text(5) = "N"
                 End If
-                tmp_s(6) = mm.Version
-                tmp_s(7) = mm.detail_list("ethaddr").Replace(":", "")
+                cell_text(6) = dev.Version
+                cell_text(7) = dev.detail_list("ethaddr").Replace(":", "")
             End If
 
             ' Mode 1, from a name containing "gateway", goes to the transmitter table and gets a
             ' preview snapshot at the same row index. Every other Mode, including one never set,
             ' goes to the receiver table.
-            If mm.Mode = MODE_HOST Then
+            If dev.Mode = MODE_HOST Then
                 tshowed_n += 1
-                TextBox1.Text &= mm.Ip + vbCrLf
-                o = dgvTx.Rows.Add(New Object() {tmp_s(0), tmp_s(1), tmp_s(2), tmp_s(3), tmp_s(4), tmp_s(5), tmp_s(6), tmp_s(7)})
+                TextBox1.Text &= dev.Ip + vbCrLf
+                o = dgvTx.Rows.Add(New Object() {cell_text(0), cell_text(1), cell_text(2), cell_text(3), cell_text(4), cell_text(5), cell_text(6), cell_text(7)})
                 ' Rows are found again by Tag = IP. Cells(0).Tag = "Valid" turns on the tooltip in
                 ' CellFormatting.
-                dgvTx.Rows(o).Tag = mm.Ip
-                If mm.Valid Then
+                dgvTx.Rows(o).Tag = dev.Ip
+                If dev.Valid Then
                     dgvTx.Rows(o).Cells(0).Tag = "Valid"
                 Else
                     dgvTx.Rows(o).Cells(0).Tag = ""
                 End If
                 lblTransmitter.Text = "Transmitter: " & dgvTx.Rows.Count.ToString()
-                Me.AddPreview(mm, o)
+                Me.AddPreview(dev, o)
             Else
                 rshowed_n += 1
-                TextBox1.Text &= mm.Ip + vbCrLf
-                o = dgvRx.Rows.Add(New Object() {tmp_s(0), tmp_s(1), tmp_s(2), tmp_s(3), tmp_s(4), tmp_s(5), tmp_s(6), tmp_s(7)})
-                dgvRx.Rows(o).Tag = mm.Ip
-                If mm.Valid Then
+                TextBox1.Text &= dev.Ip + vbCrLf
+                o = dgvRx.Rows.Add(New Object() {cell_text(0), cell_text(1), cell_text(2), cell_text(3), cell_text(4), cell_text(5), cell_text(6), cell_text(7)})
+                dgvRx.Rows(o).Tag = dev.Ip
+                If dev.Valid Then
                     dgvRx.Rows(o).Cells(0).Tag = "Valid"
                 Else
                     dgvRx.Rows(o).Cells(0).Tag = ""
@@ -943,7 +941,6 @@ Public Class AV950Setting
             Dim ip As String = n
             Dim b_found As Boolean = False
             Dim i As Integer = 0
-            i = 0
             Do While i <= (dgvTx.Rows.Count - 1)
                 If ip.Equals(dgvTx.Rows(i).Tag) Then
                     dgvTx.Rows.RemoveAt(i)
@@ -1228,7 +1225,7 @@ Public Class AV950Setting
             System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
-    Private Sub AV950W_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub AV950Setting_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
     End Sub
     ''' <summary>
     ''' Same rule as get_servicename_by_realname; the two must stay in step, because t_load_device
@@ -1236,15 +1233,15 @@ Public Class AV950Setting
     ''' </summary>
     Private Function simplify_servicename(ByVal name As String) As String
         Dim ps As Integer
-        Dim result2 As String
+        Dim result As String
 
         ps = name.IndexOf("-")
         If Mid(name, ps + 2, 1) = "g" Then
-            result2 = "T" & Microsoft.VisualBasic.Right(name, 4)
+            result = "T" & Microsoft.VisualBasic.Right(name, 4)
         Else
-            result2 = "R" & Microsoft.VisualBasic.Right(name, 6)
+            result = "R" & Microsoft.VisualBasic.Right(name, 6)
         End If
-        Return result2
+        Return result
     End Function
 
     ''' <summary>
@@ -1758,15 +1755,15 @@ Public Class AV950Setting
     ''' </summary>
     Private Function get_servicename_by_realname(ByVal name As String) As String
         Dim ps As Integer
-        Dim result2 As String
+        Dim result As String
 
         ps = name.IndexOf("-")
         If Mid(name, ps + 2, 1) = "g" Then
-            result2 = "T" & Microsoft.VisualBasic.Right(name, 4)
+            result = "T" & Microsoft.VisualBasic.Right(name, 4)
         Else
-            result2 = "R" & Microsoft.VisualBasic.Right(name, 6)
+            result = "R" & Microsoft.VisualBasic.Right(name, 6)
         End If
-        Return result2
+        Return result
     End Function
 
     ''' <summary>
@@ -1897,17 +1894,17 @@ Public Class AV950Setting
             Exit Sub
         End If
         Dim d As device
-        Dim e As Detail
+        Dim dlg As Detail
         Dim reset As Boolean = False
         Dim update As Boolean = False
         Dim detail_enum As System.Collections.IDictionaryEnumerator
         Dim attrib As Object
 
-        e = New Detail(dev_list(ip))
-        e.Tag = ip
-        Dim result As DialogResult = e.ShowDialog()
+        dlg = New Detail(dev_list(ip))
+        dlg.Tag = ip
+        Dim result As DialogResult = dlg.ShowDialog()
         ' Disposed now: a message box it owned must not lay it out when both are finalized at exit.
-        e.Dispose()
+        dlg.Dispose()
         If result <> Windows.Forms.DialogResult.OK Then
             Exit Sub
         End If
@@ -1922,7 +1919,7 @@ Public Class AV950Setting
 
         ' For a factory reset the row goes first. Status 10 then lets pooling_timer drop the
         ' device, so it returns as a new entry after the reboot.
-        If e.bFactory Then
+        If dlg.bFactory Then
 
             remove_device(d.Ip)
             SyncLock d
@@ -1934,11 +1931,11 @@ Public Class AV950Setting
         Else
             reset = False
             update = False
-            detail_enum = e.detail_list.GetEnumerator
+            detail_enum = dlg.detail_list.GetEnumerator
 
             While detail_enum.MoveNext
                 attrib = detail_enum.Current
-                If e.detail_list(attrib.key) <> d.detail_list(attrib.key) Then
+                If dlg.detail_list(attrib.key) <> d.detail_list(attrib.key) Then
                     If attrib.key = "custom_name" Then
                         ' From "A6.5" a name change is sent as an event and needs no save. Older
                         ' versions write it with astparam and need a save, but no reboot.
